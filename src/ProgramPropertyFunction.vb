@@ -196,7 +196,7 @@ Public Class ProgramPropertyFunction
                                                           CInt(aTable.Rows(index).Item("KeyTypeID")), _
                                                           CInt(aTable.Rows(index).Item("KeyID")), _
                                                           propertyNameCheck, _
-                                                          CInt(aTable.Rows(index).Item("PropertyValue")), _
+                                                          If(IsDBNull(aTable.Rows(index).Item("PropertyValue")), 0, CInt(aTable.Rows(index).Item("PropertyValue"))), _
                                                           propertyTextValueCheck, _
                                                           propertyDateValueCheck))
 

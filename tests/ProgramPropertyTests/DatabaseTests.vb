@@ -61,6 +61,7 @@ Public Class DatabaseTests
         Assert.Equal("", list(3).PropertyName)
         Assert.Equal("", list(3).PropertyTextValue)
         Assert.Equal(Date.MinValue, list(3).PropertyDateValue)
+        Assert.Equal(0, GetProgramPropertyValue(ListProgramPropertyIntoList(dbUtil, conn, PropertyProgramType.Inventory, 5, 9), 7, -1))
     End Sub
 
     <Fact>
