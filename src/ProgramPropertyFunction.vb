@@ -1,8 +1,6 @@
 Imports System.Data
-Imports System.Data.SqlClient.SqlConnection
 Imports MySql.Data.MySqlClient
 Imports POSMySQL.POSControl
-Imports System.Windows
 
 Public Class ProgramPropertyFunction
     Enum PropertyProgramType
