@@ -88,7 +88,7 @@ Public Class ProgramPropertyFunction
         Next
         If found = False Then
             ''Add New one
-            ProgramPropertyFunction.AddProgramPropertyData(propertyList, propertyID, 1, 0, "", setPropertyValue, setTextValue, setDateValue)
+            ProgramPropertyFunction.AddProgramPropertyData(propertyList, propertyID, PropertyKeyType.ProductLevel, 0, "", setPropertyValue, setTextValue, setDateValue)
         End If
 
 
