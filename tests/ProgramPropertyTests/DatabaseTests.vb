@@ -1,8 +1,8 @@
 Imports System.IO
 
 ''' <summary>
-''' Jobs 3 and 8, on the MariaDB server that PROGRAMPROPERTY_TEST_DB points at, with tables made
-''' from src/ProgramProperty.sql.
+''' Loading property lists from, and reading single properties straight out of, the MariaDB
+''' server that PROGRAMPROPERTY_TEST_DB points at, with tables made from src/ProgramProperty.sql.
 ''' </summary>
 Public Class DatabaseTests
     Implements IDisposable

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 1, 2 and 4 to 7: property lists in memory, string arrays and Name=Value texts.
+''' Property lists in memory, string arrays and Name=Value texts.
 ''' </summary>
 Public Class ListTests
 
